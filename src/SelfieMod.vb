@@ -867,13 +867,13 @@ Partial Public Class Selfie
     ''' </summary>
     Private Sub changeZoom(ByVal offset As Double)
         camFOV += offset
-        zoomAmount = camFOV - 65
-        myNative.mainSettings.WriteINI("zoomAmount", "general", zoomAmount)
         If camFOV > 77 Then
             camFOV = 77
         ElseIf camFOV < 36 Then
             camFOV = 36
         End If
+        zoomAmount = camFOV - 65
+        myNative.mainSettings.WriteINI("zoomAmount", "general", zoomAmount)
         camAux.FOV = camFOV
     End Sub
 
