@@ -83,15 +83,19 @@ Public Class JobTests
         Assert.True(Game.CurrentCamera.Direction.Z < 0)
     End Sub
 
-    <Fact> Public Sub J8_ZoomIsSavedAndUsedAtTheNextStart()
-        Feed("key F10", "wheel up")
-        Assert.Equal(67.0F, Game.CurrentCamera.FOV)
-        Assert.Contains("zoomAmount=2", Settings())
+    <Fact> Public Sub J8_ZoomStaysWithin36And77IsSavedAndUsedAtTheNextStart()
+        Feed("key F10")
+        For i As Integer = 1 To 7
+            Feed("wheel up")
+        Next
+        Assert.Equal(77.0F, Game.CurrentCamera.FOV)
+        Assert.Contains("zoomAmount=12", Settings())
         Program.Start()
         Feed("key F10")
-        Assert.Equal(67.0F, Game.CurrentCamera.FOV)
-        Feed("pad 7")
-        Assert.True(Game.CurrentCamera.FOV < 67)
+        Assert.Equal(77.0F, Game.CurrentCamera.FOV)
+        Feed("pad 7 1000")
+        Assert.Equal(36.0F, Game.CurrentCamera.FOV)
+        Assert.Contains("zoomAmount=-29", Settings())
     End Sub
 
     <Fact> Public Sub J9_HoldingHideDrawsNothingAndFreezesTime()

@@ -69,19 +69,4 @@ Public Class RuleTests
         Assert.Contains("""1 from 1""", Drawn())
     End Sub
 
-    <Fact> Public Sub Zoom_StaysWithin36And77AndSoDoesTheSavedZoom()
-        Feed("key F10")
-        For i As Integer = 1 To 7
-            Feed("wheel up")
-        Next
-        Assert.Equal(77.0F, Game.CurrentCamera.FOV)
-        Assert.Contains("zoomAmount=12", Settings())
-        Program.Start()
-        Feed("key F10")
-        Assert.Equal(77.0F, Game.CurrentCamera.FOV)
-        Feed("pad 7 1000")
-        Assert.Equal(36.0F, Game.CurrentCamera.FOV)
-        Assert.Contains("zoomAmount=-29", Settings())
-    End Sub
-
 End Class
