@@ -302,7 +302,7 @@ Partial Public Class Selfie
             End If
         End If
 
-        If key = hkTakeSelfie Then
+        If key = hkTakeSelfie AndAlso Exists(camAux) AndAlso camAux.isActive Then
             takeAPhoto()
             Exit Sub
         End If

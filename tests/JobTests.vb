@@ -113,6 +113,9 @@ Public Class JobTests
     End Sub
 
     <Fact> Public Sub J10_TakeWritesAJpegAndReturnsToTheMenu()
+        Feed("key P", "wait 200")
+        Assert.False(IO.Directory.Exists(photoFolder))
+        Assert.False(MenuShown())
         Feed("key F10", "key P", "wait 200")
         Dim files As String() = IO.Directory.GetFiles(photoFolder, "photo_*.jpg")
         Assert.Single(files)
