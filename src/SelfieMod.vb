@@ -503,10 +503,12 @@ Partial Public Class Selfie
             End If
 
             If IO.Directory.Exists(photoPath) Then
-                ' Date and time fields are not zero-padded and stop at seconds, so two requests in
-                ' the same second produce the same name. The "photo_" prefix and ".jpg" suffix
+                ' Date and time fields are not zero-padded and stop at seconds, so a second photo in
+                ' the same second gets the milliseconds too. The "photo_" prefix and ".jpg" suffix
                 ' match the pattern loadPhotos searches for.
-                photoPath &= "photo_" & Now.Day & "." & Now.Month & "." & Now.Year & "-" & Now.Hour & "." & Now.Minute & "." & Now.Second & ".jpg"
+                photoPath &= "photo_" & Now.Day & "." & Now.Month & "." & Now.Year & "-" & Now.Hour & "." & Now.Minute & "." & Now.Second
+                If IO.File.Exists(photoPath & ".jpg") Then photoPath &= "." & Now.Millisecond
+                photoPath &= ".jpg"
 
                 photoFileName = photoPath
 

@@ -123,6 +123,10 @@ Public Class JobTests
         Assert.Equal({&HFF, &HD8}, {bytes(0), bytes(1)})
         Assert.Contains("DRAW_RECT(", Natives())
         Assert.True(MenuShown())
+        Threading.Thread.Sleep(1000 - Now.Millisecond)
+        MakePhotos(Now.ToString("'photo_'d.M.yyyy-H.m.s'.jpg'"))
+        Feed("key P", "wait 200")
+        Assert.Equal(3, IO.Directory.GetFiles(photoFolder, "photo_*.jpg").Length)
     End Sub
 
     <Fact> Public Sub J11_BrowseWrapsTogglesFullScreenAndReturns()
