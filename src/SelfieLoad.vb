@@ -42,7 +42,7 @@ Partial Public Class Selfie
             xhkZoomIn = .ReadINI("xhkZoomIn", "general", 7S)
             xhkZoomOut = .ReadINI("xhkZoomOut", "general", 5S)
 
-            sGUI = .ReadINI("GUID", "general", "6f1c3d2a-8b4e-4a57-9c21-5e0d7b3a9f64")
+            sGUID = .ReadINI("GUID", "general", "6f1c3d2a-8b4e-4a57-9c21-5e0d7b3a9f64")
             sCellPhone = .ReadINI("cellPhoneModel", "general", "amb_mobile_1")
             scriptDisplayName = .ReadINI("scriptDisplayName", "general", "Selfie")
             scriptCommandLine = .ReadINI("scriptCommandLine", "general", "selfie")

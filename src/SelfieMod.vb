@@ -7,7 +7,7 @@ Partial Public Class Selfie
 
     Dim scriptDisplayName As String
     Dim scriptCommandLine As String
-    Dim sGUI As String
+    Dim sGUID As String
     Dim bModOK As Boolean
 
     Private Shared TRandom As Random
@@ -146,10 +146,10 @@ Partial Public Class Selfie
             ' must be continuous.
             timeDeletingPhoto = Now
         Else
-            Dim secwheel As Int16 = 2
+            Dim secsToDelete As Int16 = 2
             ' The Double-to-Int16 conversion rounds. Held for 0.6 s gives 1.4, shown as 1. Held
             ' for 1.6 s gives 0.4, which becomes 0, and the delete runs.
-            Dim secs As Int16 = secwheel - Now.Subtract(timeDeletingPhoto).TotalSeconds
+            Dim secs As Int16 = secsToDelete - Now.Subtract(timeDeletingPhoto).TotalSeconds
             If secs <= 0 Then 'Borrar foto!
                 ' The index is taken before removal, so after Remove the same index points at the
                 ' photo that followed the deleted one.
@@ -196,13 +196,13 @@ Partial Public Class Selfie
 
     Private Overloads Sub waitForModMenuResponse()
         Try
-            GUID = New Guid(sGUI)
-            Dim endTime As Date = Now
+            GUID = New Guid(sGUID)
+            Dim startTime As Date = Now
 
             ' The "add" request is resent every 100 ms until modMenuAdded sets the flag or 1 s
-            ' passes, so about ten tries. An sGUI that is not a valid Guid throws before any
+            ' passes, so about ten tries. An sGUID that is not a valid Guid throws before any
             ' attempt and is reported.
-            While Not bAddedToModsList AndAlso Now.Subtract(endTime).TotalMilliseconds < 1000
+            While Not bAddedToModsList AndAlso Now.Subtract(startTime).TotalMilliseconds < 1000
                 SendScriptCommand("54934b85-ffff-ffff-ffff-1051db2f6b29", "add", GUID.ToString, scriptDisplayName, "")
                 Wait(100)
             End While
@@ -682,16 +682,16 @@ Partial Public Class Selfie
     Private Sub updateCameraPos()
         Dim camPosBone As Vector3 = Player.Character.GetBonePosition(CType(13778, Bone)) + Vector3.WorldUp * 0.05
         Dim camHeadingOffsetLocal As Double = camHeadingOffset
-        Dim camHeadingOffsetZDir As Double = camZDirOffset
+        Dim camZDirOffsetLocal As Double = camZDirOffset
         ' The per-vehicle offsets, and all heading or vertical offsets, take effect only in selfie
         ' mode. The rear camera ignores them.
         If bSelfieMode Then
             If playerInBike Then
                 camHeadingOffsetLocal = camHeadingOffset_b
-                camHeadingOffsetZDir = camZDirOffset_b
+                camZDirOffsetLocal = camZDirOffset_b
             ElseIf playerInVehicle Then
                 camHeadingOffsetLocal = camHeadingOffset_v
-                camHeadingOffsetZDir = camZDirOffset_v
+                camZDirOffsetLocal = camZDirOffset_v
             End If
 
             ' playerInVehicle is also True on bikes, so the extra 0.1 rise applies only on foot.
@@ -713,7 +713,7 @@ Partial Public Class Selfie
             ' offset is scaled by 0.5.
             camDir += (Vector3.Normalize(Player.Character.GetBonePosition(CType(1205, Bone)) + _
                            Player.Character.GetOffsetPosition(Vector3.RelativeRight * camHeadingOffsetLocal * 0.01) - playerPos + _
-                           Player.Character.GetOffsetPosition(Vector3.RelativeTop * camHeadingOffsetZDir * 0.5) - playerPos - _
+                           Player.Character.GetOffsetPosition(Vector3.RelativeTop * camZDirOffsetLocal * 0.5) - playerPos - _
                            camPosBone _
                        ) - camDir) * 0.5
             camPos += (camPosBone - playerPos - camPos) * 0.5
