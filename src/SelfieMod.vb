@@ -178,10 +178,10 @@ Partial Public Class Selfie
                 ' Example: with three photos, deleting the one at index 2 leaves a count of 2.
                 ' Index 2 is past the end, so the first photo is shown. With none left, the view
                 ' returns to the menu.
-                If idx <= photos.Count - 1 Then 'An next sibling photo, select it
+                If idx <= photos.Count - 1 Then 'A next sibling photo, select it
                     actualPhotoOnScreen = photos(idx)
                 Else
-                    If photos.Count > 0 Then 'No next, but count > 0, so select the fist photo
+                    If photos.Count > 0 Then 'No next, but count > 0, so select the first photo
                         actualPhotoOnScreen = photos(0)
                     Else 'No more photos, go back to the menu
                         showMenu()
@@ -194,7 +194,7 @@ Partial Public Class Selfie
         End If
     End Sub
 
-    Private Overloads Sub waitForModMenuResponse()
+    Private Sub waitForModMenuResponse()
         Try
             GUID = New Guid(sGUID)
             Dim startTime As Date = Now
@@ -1064,7 +1064,7 @@ Partial Public Class Selfie
             Else
                 e.Graphics.DrawSprite(actualPhotoOnScreen.photoTexture, screenCenter.X, screenCenter.Y, Game.Resolution.Width, Game.Resolution.Height, 0)
             End If
-            e.Graphics.DrawText((photos.IndexOf(actualPhotoOnScreen) + 1) & " from " & photos.Count, CSng(Game.Resolution.Width * 0.95), 25, photoFont)
+            e.Graphics.DrawText((photos.IndexOf(actualPhotoOnScreen) + 1) & " from " & photos.Count, Game.Resolution.Width * 0.95, 25, photoFont)
         End If
 
     End Sub

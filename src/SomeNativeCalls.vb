@@ -115,7 +115,7 @@ Public Class SomeNativeCalls
 
         Public Sub Tick(ByVal e As GraphicsEventArgs)
             If Now < timeHide AndAlso sText <> "" Then
-                e.Graphics.DrawText(sText, CSng(Game.Resolution.Width * 0.4), CSng(Game.Resolution.Height * 0.85))
+                e.Graphics.DrawText(sText, Game.Resolution.Width * 0.4, Game.Resolution.Height * 0.85)
             End If
         End Sub
     End Class
