@@ -6,12 +6,12 @@ Imports System.Windows.Forms
 Public Class JobTests
     Inherits GameTest
 
-    <Fact> Public Sub J1_LoadRegistersOnceWithTheModsMenu()
+    <Fact> Public Sub LoadRegistersOnceWithTheModsMenu()
         Assert.Equal({"mods menu: added Selfie"}, Game.Console.Lines)
         Assert.False(MenuShown())
     End Sub
 
-    <Fact> Public Sub J1_AnInvalidGuidIsReportedAndTheModStillWorks()
+    <Fact> Public Sub AnInvalidGuidIsReportedAndTheModStillWorks()
         IO.File.WriteAllText("Scripts/Selfie files/Selfie.ini", "[general]" & vbLf & "GUID=not-a-guid" & vbLf)
         Program.Start()
         Assert.Empty(Game.Console.Lines)
@@ -20,7 +20,7 @@ Public Class JobTests
         Assert.True(MenuShown())
     End Sub
 
-    <Fact> Public Sub J2_OpenByHotkeyConsoleAndModsMenu()
+    <Fact> Public Sub OpenByHotkeyConsoleAndModsMenu()
         For Each opener As String In {"key F10", "console selfie", "mods show"}
             Feed(opener)
             Assert.True(MenuShown(), opener)
@@ -33,7 +33,7 @@ Public Class JobTests
         Assert.Contains("selfie - Show Selfie menu", Game.Console.Lines)
     End Sub
 
-    <Fact> Public Sub J3_CloseByItemKeysPadAndModsMenu()
+    <Fact> Public Sub CloseByItemKeysPadAndModsMenu()
         For Each closer As String() In {New String() {"key Up", "key Enter"}, New String() {"key Back"}, New String() {"gamekey 3"}, New String() {"pad 17"}}
             Feed("key F10")
             Feed(closer)
@@ -48,7 +48,7 @@ Public Class JobTests
         Assert.False(MenuShown())
     End Sub
 
-    <Fact> Public Sub J4_OffsetsAreSavedPerContextAndReadBack()
+    <Fact> Public Sub OffsetsAreSavedPerContextAndReadBack()
         Feed("key F10", "key Enter", "vehicle car", "key Down", "key Enter")
         Assert.Contains("camHeadingOffset=5", Settings())
         Assert.Contains("camHeadingOffset_v=-5", Settings())
@@ -59,12 +59,12 @@ Public Class JobTests
         Assert.Contains("camHeadingOffset_v=-5", Settings())
     End Sub
 
-    <Fact> Public Sub J5_FaceItemPlaysItsFacialAnimation()
+    <Fact> Public Sub FaceItemPlaysItsFacialAnimation()
         Feed("key F10", "key Down", "key Down", "key Down", "key Down", "key Down", "key Enter")
         Assert.Contains("TASK_PLAY_ANIM_FACIAL(GTA.Ped, PLYR_MOOD_HAPPY, FACIALS@M_HI", Natives())
     End Sub
 
-    <Fact> Public Sub J6_GunPoseTogglesAndRestartsTheCamera()
+    <Fact> Public Sub GunPoseTogglesAndRestartsTheCamera()
         Game.LocalPlayer.Character.Weapons.Current = 7
         Feed("key F10", "key Up", "key Up", "key Up", "key Up", "key Up", "key Enter")
         Assert.Contains("> Gun pose: True", Drawn())
@@ -74,7 +74,7 @@ Public Class JobTests
         Assert.Contains("> Gun pose: False", Drawn())
     End Sub
 
-    <Fact> Public Sub J7_SwitchFlipsTheCameraBehindAFade()
+    <Fact> Public Sub SwitchFlipsTheCameraBehindAFade()
         Feed("key F10")
         Assert.True(Game.CurrentCamera.Direction.Z > 0)
         Feed("key Up", "key Up", "key Up", "key Up", "key Enter")
@@ -83,7 +83,7 @@ Public Class JobTests
         Assert.True(Game.CurrentCamera.Direction.Z < 0)
     End Sub
 
-    <Fact> Public Sub J8_ZoomStaysWithin36And77IsSavedAndUsedAtTheNextStart()
+    <Fact> Public Sub ZoomStaysWithin36And77IsSavedAndUsedAtTheNextStart()
         Feed("key F10")
         For i As Integer = 1 To 7
             Feed("wheel up")
@@ -98,7 +98,7 @@ Public Class JobTests
         Assert.Contains("zoomAmount=-29", Settings())
     End Sub
 
-    <Fact> Public Sub J9_HoldingHideDrawsNothingAndFreezesTime()
+    <Fact> Public Sub HoldingHideDrawsNothingAndFreezesTime()
         Feed("key F10")
         Game.KeysHeld.Add(Keys.H)
         Program.Frames(50)
@@ -112,7 +112,7 @@ Public Class JobTests
         Assert.True(Game.LocalPlayer.CanControlCharacter)
     End Sub
 
-    <Fact> Public Sub J10_TakeWritesAJpegAndReturnsToTheMenu()
+    <Fact> Public Sub TakeWritesAJpegAndReturnsToTheMenu()
         Feed("key P", "wait 200")
         Assert.False(IO.Directory.Exists(photoFolder))
         Assert.False(MenuShown())
@@ -129,7 +129,7 @@ Public Class JobTests
         Assert.Equal(3, IO.Directory.GetFiles(photoFolder, "photo_*.jpg").Length)
     End Sub
 
-    <Fact> Public Sub J11_BrowseWrapsTogglesFullScreenAndReturns()
+    <Fact> Public Sub BrowseWrapsTogglesFullScreenAndReturns()
         MakePhotos("photo_a.jpg", "photo_b.jpg")
         Feed("key F10", "key Up", "key Up", "key Enter")
         Assert.Contains("""1 from 2""", Drawn())
@@ -146,7 +146,7 @@ Public Class JobTests
         Assert.DoesNotContain(" from ", Drawn())
     End Sub
 
-    <Fact> Public Sub J12_HoldingDeleteDeletesThePhoto()
+    <Fact> Public Sub HoldingDeleteDeletesThePhoto()
         MakePhotos("photo_a.jpg", "photo_b.jpg")
         Feed("key F10", "key Up", "key Up", "key Enter")
         Game.KeysHeld.Add(Keys.Delete)
@@ -161,7 +161,7 @@ Public Class JobTests
         Assert.True(MenuShown())
     End Sub
 
-    <Fact> Public Sub J13_MouseMovesThePoseWithinItsBounds()
+    <Fact> Public Sub MouseMovesThePoseWithinItsBounds()
         Feed("key F10", "mouse 0 -100")
         Assert.Contains("SET_CHAR_ANIM_CURRENT_TIME(GTA.Ped, selfie, base, 0.535)", Natives())
         Feed("mouse 0 -5000")
